@@ -290,6 +290,7 @@ Public Class MainForm
                 Next
                 If Not bFound Then
                     oBadLayer = New BadLayer(sLayer)
+                    oBadLayer.Add()
                 End If
                 BadLayerColl.Add(oBadLayer, sLayer)
             End Try
@@ -371,6 +372,7 @@ Public Class MainForm
         ' Verify AutoCAD is running
         If AcadApp Is Nothing Then
             MsgBox("DXFtoDWG Unable to Launch AutoCad!")
+            Me.Show()
             Return
         End If
 
@@ -384,6 +386,8 @@ Public Class MainForm
             ' Verify Valid Folder Here 
             If Dir(lblsfolder.Text, vbDirectory) = "" Then
                 MsgBox("Invalid Source Folder Selected!", , "DXFtoDWG Batch Error")
+                Me.Show()
+                AcadApp.Quit()
                 Return
 
             End If
