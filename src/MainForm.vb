@@ -93,6 +93,8 @@ Public Class MainForm
                 ' colour and line type.
                 If UBound(slines) < 3 Then
                     sErrors &= vbTab & "Invalid Number of Elements on Line No. " & iLine & vbCrLf
+                ElseIf Not IsNumeric(slines(2)) Then
+                    sErrors &= vbTab & "Invalid Color Number on Line No. " & iLine & vbCrLf
                 Else
                     Dim layers() As String = Split(slines(0), ",")
                     ' The colour field must convert to Short.
@@ -309,11 +311,11 @@ Public Class MainForm
                 sLayer = objText.TextString
 
                 ' Get ScaleFactor
-                If sLayer Like sScaleTextCode & "*" Then
+                If sLayer Like sScaleTextCode & "*" AndAlso IsNumeric(Mid(sLayer, Len(sScaleTextCode) + 1)) Then
                     ' The plot-scale note holds a value after the code prefix, divided by 25.4
                     ' here; "NHWLPLOTSCALE:254" gives 10. When several text entities match, the
-                    ' last one visited sets the factor. Text after the prefix must convert to a
-                    ' number.
+                    ' last one visited sets the factor. A note whose text after the prefix is not
+                    ' a number is skipped.
                     dScaleFactor = Mid(sLayer, Len(sScaleTextCode) + 1) / 25.4
                 End If
             ElseIf TypeOf obj Is Autodesk.AutoCAD.Interop.Common.AcadLWPolyline Then
@@ -380,7 +382,14 @@ Public Class MainForm
         Dim sFolder As String = Me.lblsfolder.Text & "\"
         If CDwg.Checked Then
             ' Open file to convert
-            AcadApp.Documents.Open(lblFileName.Text, True)
+            Try
+                AcadApp.Documents.Open(lblFileName.Text, True)
+            Catch ex As Exception
+                MsgBox("Unable to Open File '" & lblFileName.Text & "'!")
+                Me.Show()
+                AcadApp.Quit()
+                Return
+            End Try
             DoDrawing(sLog, "")
         Else
             ' Verify Valid Folder Here 

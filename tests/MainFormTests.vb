@@ -121,7 +121,7 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub MappingFileErrorsStopTheConversion()
-        WriteMapping("errors.txt", "$ a comment", "PIPE P-PIPE 1 DASHED", "EQUI E-EQUI 4", "STEEL,PIPE S-STEEL 2 HIDDEN")
+        WriteMapping("errors.txt", "$ a comment", "PIPE P-PIPE 1 DASHED", "EQUI E-EQUI 4", "STEEL,PIPE S-STEEL 2 HIDDEN", "CABLE C-CABLE red DASHED")
         Dim source As String = WriteDrawing("errors.dxf", "0|LINE|8|PIPE")
         Dim form As MainForm = ShowMainForm("errors.txt")
         form.CDwg.Checked = True
@@ -131,6 +131,7 @@ Public Class MainFormTests
         Assert.Contains("Invalid Number of Elements on Line No. 3" & vbCrLf, message)
         Assert.Contains("You Can Only List a PDMS Layer[PIPE] One Time. Duplicate Found Line No. 4", message)
         Assert.DoesNotContain("Line No. 1" & vbCrLf, message)
+        Assert.Contains("Invalid Color Number on Line No. 5" & vbCrLf, ConvertExpectingMessage(form))
 
         form.lstMappingFiles.SelectedIndex = -1
         Assert.Equal("You Must Have at Least 1 PDMSLayerMap File!", ConvertExpectingMessage(form))
@@ -140,12 +141,15 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
-    Public Sub InvalidSourceFolderIsReported()
+    Public Sub InvalidSourceIsReported()
         WriteMapping("folder.txt", "PIPE P-PIPE 1 DASHED")
         Dim form As MainForm = ShowMainForm("folder.txt")
         form.lblsfolder.Text = Path.Combine(drawingFolder, "missing")
 
         Assert.Equal("Invalid Source Folder Selected!", ConvertExpectingMessage(form))
+        Assert.True(form.Visible)
+        form.CDwg.Checked = True
+        Assert.Equal("Unable to Open File '???'!", ConvertExpectingMessage(form))
         Assert.True(form.Visible)
         form.Close()
     End Sub
@@ -154,7 +158,7 @@ Public Class MainFormTests
     Public Sub ConversionRules()
         WriteMapping("rules.txt", "PIPE P-PIPE 300 DASHED", "EQUI E-EQUI 4 NOSUCH", "TEXT T-TEXT 2 CONTINUOUS")
         Dim source As String = WriteDrawing("rules.dxf", "0|LINE|8|PIPE", "0|LINE|8|EQUI",
-                                            "0|TEXT|8|TEXT|1|NHWLPLOTSCALE:254|7|Standard|41|1",
+                                            "0|TEXT|8|TEXT|1|NHWLPLOTSCALE:254|7|Standard|41|1", "0|TEXT|8|TEXT|1|NHWLPLOTSCALE:N/A",
                                             "0|LWPOLYLINE|8|PIPE|43|2|10|0|20|0", "0|POLYLINE|8|PIPE|0|VERTEX|8|PIPE|0|SEQEND",
                                             "0|LINE|8|ODD", "0|LINE|8|ODD", "0|LINE|8|ODD")
         Dim form As MainForm = ShowMainForm("rules.txt")
