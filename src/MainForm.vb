@@ -99,15 +99,14 @@ Public Class MainForm
                     Dim layers() As String = Split(slines(0), ",")
                     ' The colour field must convert to Short.
                     layerMap = New PDMSLayer(slines(1), CShort(slines(2)), slines(3))
-                    For Each semilayer As String In layers
-                        sLine = semilayer
+                    For Each sPDMSLayer As String In layers
                         Try
                             ' The key is the source layer name, so a name listed twice throws and
                             ' is logged. All comma-separated names on one line share the same
                             ' PDMSLayer.
-                            colNHWLPDMSLayers.Add(layerMap, sLine)
+                            colNHWLPDMSLayers.Add(layerMap, sPDMSLayer)
                         Catch ex As Exception
-                            sErrors &= vbTab & "You Can Only List a PDMS Layer[" & sLine & "] One Time. Duplicate Found Line No. " & iLine & vbCrLf
+                            sErrors &= vbTab & "You Can Only List a PDMS Layer[" & sPDMSLayer & "] One Time. Duplicate Found Line No. " & iLine & vbCrLf
                         End Try
                     Next
                 End If
