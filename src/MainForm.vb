@@ -204,9 +204,8 @@ Public Class MainForm
     Private Function CreateLayers(ByRef bCode As Boolean) As String
         Dim sDebug As String = ""
 
-        Dim entCount As Short = colNHWLPDMSLayers.Count
         Dim slayer As String
-        For i As Short = 1 To entCount
+        For i As Short = 1 To colNHWLPDMSLayers.Count
             Dim layerMap As PDMSLayer = colNHWLPDMSLayers.Item(i)
             'Add the required layers
             slayer = layerMap.layername
