@@ -4,8 +4,8 @@
 Public Class BadLayer
     Private slayername As String
     Private icount As Integer = 0
-    Sub New(s1 As String)
-        slayername = s1
+    Sub New(sLN As String)
+        slayername = sLN
         icount = 0
     End Sub
     ReadOnly Property layername() As String
